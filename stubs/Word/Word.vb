@@ -27,13 +27,10 @@ Namespace Microsoft.Office.Interop.Word
       Public Function Open(FileName As String) As Document
          Try
             Dim ruta As String = Path.GetFullPath(FileName)
-            Dim cabeza(1) As Byte
-            Using archivo = File.OpenRead(ruta)
-               archivo.Read(cabeza, 0, 2)
-            End Using
+            Dim contenido As Byte() = File.ReadAllBytes(ruta)
             ' Word tells the format by the content: what is not a zip is converted first.
-            If Encoding.ASCII.GetString(cabeza) <> "PK" Then ruta = ConvertirADocx(ruta)
-            Using docx = WordprocessingDocument.Open(ruta, False)
+            If Encoding.ASCII.GetString(contenido, 0, 2) <> "PK" Then contenido = ConvertirADocx(ruta)
+            Using docx = WordprocessingDocument.Open(New MemoryStream(contenido), False)
                Return New Document(docx.MainDocumentPart.Document.Body)
             End Using
          Catch ex As Exception When Not TypeOf ex Is COMException
@@ -41,7 +38,7 @@ Namespace Microsoft.Office.Interop.Word
          End Try
       End Function
 
-      Private Function ConvertirADocx(ruta As String) As String
+      Private Function ConvertirADocx(ruta As String) As Byte()
          Dim carpeta As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
          Directory.CreateDirectory(carpeta)
          Dim inicio As New ProcessStartInfo("soffice", "--headless --convert-to docx --outdir """ & carpeta & """ """ & ruta & """")
@@ -54,7 +51,9 @@ Namespace Microsoft.Office.Interop.Word
          End Using
          Dim docx As String = Path.Combine(carpeta, Path.GetFileNameWithoutExtension(ruta) & ".docx")
          If Not File.Exists(docx) Then Throw New COMException("LibreOffice no pudo convertir el archivo " & ruta)
-         Return docx
+         Dim contenido As Byte() = File.ReadAllBytes(docx)
+         Directory.Delete(carpeta, True)
+         Return contenido
       End Function
    End Class
 
