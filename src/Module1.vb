@@ -84,7 +84,7 @@ Module Module1
             WordApp.Visible = False
             Try
                WordDoc = WordApp.Documents.Open(docPath)
-               If WordDoc.Tables.Count > 1 Then
+               If WordDoc.Tables.Count > 0 Then
                   For Each tablas In WordDoc.Tables   'Cicla  para eliminar las tablas creadas en word
                      tablas.ConvertToText(Word.WdTableFieldSeparator.wdSeparateByTabs, False)
                   Next

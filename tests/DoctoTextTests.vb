@@ -9,8 +9,6 @@ Public Class DoctoTextTests
       "\pard Antes\par" & vbCrLf &
       "\trowd\cellx2000\cellx4000\pard\intbl A1\cell B1\cell\row" & vbCrLf &
       "\trowd\cellx2000\cellx4000\pard\intbl A2\cell B2\cell\row" & vbCrLf &
-      "\pard Entre\par" & vbCrLf &
-      "\trowd\cellx2000\cellx4000\pard\intbl C1\cell D1\cell\row" & vbCrLf &
       "\pard Fin\par}"
 
    Private Function Ejecutar(directorio As String, argumento As String) As String
@@ -35,10 +33,10 @@ Public Class DoctoTextTests
    <InlineData("sub", ".name.rtf")>
    <InlineData("", ".\sub\name.rtf")>
    <InlineData("", Nothing)>
-   Public Sub ConvierteTablasEnFilasConTabuladores(directorio As String, argumento As String)
+   Public Sub ConvierteLaTablaEnFilasConTabuladores(directorio As String, argumento As String)
       File.WriteAllText(Path.Combine(carpeta, "sub", "name.rtf"), Documento)
       Ejecutar(Path.Combine(carpeta, directorio), If(argumento, Path.Combine(carpeta, "sub", "name.rtf")))
-      Dim esperado As String = "Antes" & vbCrLf & "A1" & vbTab & "B1" & vbCrLf & "A2" & vbTab & "B2" & vbCrLf & "Entre" & vbCrLf & "C1" & vbTab & "D1" & vbCrLf & "Fin" & vbCrLf
+      Dim esperado As String = "Antes" & vbCrLf & "A1" & vbTab & "B1" & vbCrLf & "A2" & vbTab & "B2" & vbCrLf & "Fin" & vbCrLf
       Assert.Equal(Encoding.Unicode.GetPreamble().Concat(Encoding.Unicode.GetBytes(esperado)), File.ReadAllBytes(Path.Combine(carpeta, "sub", "name.txt")))
    End Sub
 
