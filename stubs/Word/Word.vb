@@ -50,9 +50,9 @@ Namespace Microsoft.Office.Interop.Word
             proceso.WaitForExit()
          End Using
          Dim docx As String = Path.Combine(carpeta, Path.GetFileNameWithoutExtension(ruta) & ".docx")
-         If Not File.Exists(docx) Then Throw New COMException("LibreOffice no pudo convertir el archivo " & ruta)
-         Dim contenido As Byte() = File.ReadAllBytes(docx)
+         Dim contenido As Byte() = If(File.Exists(docx), File.ReadAllBytes(docx), Nothing)
          Directory.Delete(carpeta, True)
+         If contenido Is Nothing Then Throw New COMException("LibreOffice no pudo convertir el archivo " & ruta)
          Return contenido
       End Function
    End Class
