@@ -12,19 +12,19 @@ Module Module1
    Sub Main()
 
       Dim WordApp As Word.Application = Nothing
-      Dim WordDoc As New Word.Document
+      Dim WordDoc As Word.Document = Nothing
       Dim comando As String
       Dim cad() As String 'arreglo de parametros
       Dim args As String
       args = Command()
 
-      ' Only the first space-separated token is used, so a path containing spaces is cut at the
-      ' first space.
+      ' The whole line, without its quotes, is the path, so it may hold spaces; help takes the
+      ' first space-separated token.
       cad = args.Split(" ")
-      comando = cad(0)
+      comando = args.Trim(" "c, """"c)
 
       ' Option Compare Text makes this match case-insensitive, so "AYUDA" also shows help.
-      If comando = "ayuda" Then
+      If cad(0) = "ayuda" Then
          Console.WriteLine("Utilidad para pasar un Archivo de Word a TXT   2017.")
          Console.WriteLine("Formatos permitidos *.rtf, *.doc, *.docx Salida format texto plano .txt")
          Console.WriteLine("Manera de uso Ejemplo con PATH:")
@@ -51,25 +51,25 @@ Module Module1
       Dim docPath As String
       Dim path As String = ""
       Dim tablas As Word.Table
-      If rutaArchivo.Substring(0, 2) = ".\" Then
+      If Left(rutaArchivo, 2) = ".\" Then
          stpath = "1"
          rutaArchivo = rutaArchivo.Substring(2, rutaArchivo.Length - 2)
       End If
       ' A single leading dot also marks a name relative to the current directory, e.g.
       ' ".Archivo.doc" becomes "Archivo.doc".
-      If rutaArchivo.Substring(0, 1) = "." Then
+      If Left(rutaArchivo, 1) = "." Then
          stpath = "1"
          rutaArchivo = rutaArchivo.Substring(1, rutaArchivo.Length - 1)
       End If
 
       docPath = rutaArchivo
-      nombreArchivo = rutaArchivo.Split(".")
+      nombreArchivo = GetFileName(rutaArchivo).Split(".")
 
       If stpath = "1" Then path = My.Computer.FileSystem.CurrentDirectory
 
-      ' The output name is everything before the first dot: "c:\docs\Informe.v2.doc" gives
+      ' The output name is the file name's part before its first dot: "c:\docs\Informe.v2.doc" gives
       ' "c:\docs\Informe.txt".
-      appPath = nombreArchivo(0)
+      appPath = Left(rutaArchivo, rutaArchivo.Length - GetFileName(rutaArchivo).Length) & nombreArchivo(0)
          appPath += ".txt"
       If stpath = "1" Then
          ' Relative names get the current directory prefixed for both input and output.
@@ -78,14 +78,14 @@ Module Module1
       End If
 
          WordApp = Nothing
-         WordDoc = New Word.Document
+         WordDoc = Nothing
 
          WordApp = New Word.Application
             WordApp.Visible = False
             Try
                WordDoc = WordApp.Documents.Open(docPath)
                If WordDoc.Tables.Count > 0 Then
-                  For Each tablas In WordDoc.Tables   'Cicla  para eliminar las tablas creadas en word
+                  For Each tablas In WordDoc.Tables.Cast(Of Word.Table)().ToList()   'Cicla  para eliminar las tablas creadas en word
                      tablas.ConvertToText(Word.WdTableFieldSeparator.wdSeparateByTabs, False)
                   Next
                End If

@@ -2,7 +2,7 @@
 Public Class DoctoTextTests
    Implements IDisposable
 
-   ' The output name is everything before the first dot, so the folder's path holds none.
+   ' A fresh folder for each test, holding the folder "sub".
    Private ReadOnly carpeta As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "doctotext" & Guid.NewGuid().ToString("N"), "sub")).Parent.FullName
 
    Private Const Documento As String = "{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}" & vbCrLf &
@@ -30,19 +30,23 @@ Public Class DoctoTextTests
    End Sub
 
    <Theory>
-   <InlineData("sub", ".name.rtf")>
-   <InlineData("", ".\sub\name.rtf")>
-   <InlineData("", Nothing)>
-   Public Sub ConvierteLaTablaEnFilasConTabuladores(directorio As String, argumento As String)
-      File.WriteAllText(Path.Combine(carpeta, "sub", "name.rtf"), Documento)
-      Ejecutar(Path.Combine(carpeta, directorio), If(argumento, Path.Combine(carpeta, "sub", "name.rtf")))
+   <InlineData("sub", "sub", ".name.rtf")>
+   <InlineData("sub", "", ".\sub\name.rtf")>
+   <InlineData("sub", "", Nothing)>
+   <InlineData("mis.docs", "", Nothing)>
+   <InlineData("mis docs", "", Nothing)>
+   Public Sub ConvierteLaTablaEnFilasConTabuladores(subcarpeta As String, directorio As String, argumento As String)
+      File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(carpeta, subcarpeta)).FullName, "name.rtf"), Documento)
+      Ejecutar(Path.Combine(carpeta, directorio), If(argumento, Path.Combine(carpeta, subcarpeta, "name.rtf")))
       Dim esperado As String = "Antes" & vbCrLf & "A1" & vbTab & "B1" & vbCrLf & "A2" & vbTab & "B2" & vbCrLf & "Fin" & vbCrLf
-      Assert.Equal(Encoding.Unicode.GetPreamble().Concat(Encoding.Unicode.GetBytes(esperado)), File.ReadAllBytes(Path.Combine(carpeta, "sub", "name.txt")))
+      Assert.Equal(Encoding.Unicode.GetPreamble().Concat(Encoding.Unicode.GetBytes(esperado)), File.ReadAllBytes(Path.Combine(carpeta, subcarpeta, "name.txt")))
    End Sub
 
-   <Fact>
-   Public Sub ArchivoQueNoExisteDaError()
-      Assert.Contains("ERROR!!!", Ejecutar(carpeta, ".nada.doc"))
+   <Theory>
+   <InlineData(".nada.doc")>
+   <InlineData("n")>
+   Public Sub ArchivoQueNoExisteDaError(argumento As String)
+      Assert.Contains("ERROR!!!", Ejecutar(carpeta, argumento))
       Assert.Empty(Directory.GetFiles(carpeta, "*.txt", SearchOption.AllDirectories))
    End Sub
 

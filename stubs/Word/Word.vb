@@ -61,9 +61,6 @@ Namespace Microsoft.Office.Interop.Word
       ' Paragraph texts (String) and tables, in document order.
       Private ReadOnly partes As New List(Of Object)
 
-      Public Sub New()
-      End Sub
-
       Friend Sub New(cuerpo As W.Body)
          For Each elemento In cuerpo.ChildElements
             If TypeOf elemento Is W.Paragraph Then
@@ -74,8 +71,7 @@ Namespace Microsoft.Office.Interop.Word
          Next
       End Sub
 
-      ' A new list on each call, as Word drops a converted table, so converting inside For Each
-      ' leaves the loop whole.
+      ' The tables not yet converted, as Word drops a converted table from the document's Tables.
       Public ReadOnly Property Tables As List(Of Table)
          Get
             Return partes.OfType(Of Table)().Where(Function(tabla) Not tabla.Convertida).ToList()
