@@ -2,8 +2,8 @@
 Public Class DoctoTextTests
    Implements IDisposable
 
-   ' A fresh folder for each test, holding the folder "sub".
-   Private ReadOnly carpeta As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "doctotext" & Guid.NewGuid().ToString("N"), "sub")).Parent.FullName
+   ' A fresh folder for each test.
+   Private ReadOnly carpeta As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "doctotext" & Guid.NewGuid().ToString("N"))).FullName
 
    Private Const Documento As String = "{\rtf1\ansi\deff0{\fonttbl{\f0 Arial;}}" & vbCrLf &
       "\pard Antes\par" & vbCrLf &
