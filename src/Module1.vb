@@ -11,8 +11,6 @@ Module Module1
 
    Sub Main()
 
-      Dim WordApp As Word.Application = Nothing
-      Dim WordDoc As Word.Document = Nothing
       Dim comando As String
       Dim cad() As String 'arreglo de parametros
       Dim args As String
