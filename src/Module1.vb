@@ -90,7 +90,7 @@ Module Module1
                WordDoc.SaveAs(appPath, FileFormat:=Word.WdSaveFormat.wdFormatUnicodeText)
                Return
             Catch com_excep As System.Runtime.InteropServices.COMException
-               Console.WriteLine("ERROR!!! {0}", com_excep.Message.ToString)
+               Console.WriteLine("ERROR!!! {0}", com_excep.Message)
 
             Finally
                ' Closing without saving leaves the source document free of the table conversion.
