@@ -45,7 +45,7 @@ Module Module1
       Dim WordApp As Word.Application
       Dim WordDoc As Word.Document
       Dim nombreArchivo() As String
-      Dim appPath As String
+      Dim txtPath As String
       Dim docPath As String
       Dim path As String = ""
       Dim tablas As Word.Table
@@ -67,12 +67,12 @@ Module Module1
 
       ' The output name is the file name's part before its first dot: "c:\docs\Informe.v2.doc" gives
       ' "c:\docs\Informe.txt".
-      appPath = Left(rutaArchivo, rutaArchivo.Length - GetFileName(rutaArchivo).Length) & nombreArchivo(0)
-         appPath += ".txt"
+      txtPath = Left(rutaArchivo, rutaArchivo.Length - GetFileName(rutaArchivo).Length) & nombreArchivo(0)
+         txtPath += ".txt"
       If stpath = "1" Then
          ' Relative names get the current directory prefixed for both input and output.
          docPath = path + "\" & docPath
-         appPath = path + "\" & appPath
+         txtPath = path + "\" & txtPath
       End If
 
          WordApp = Nothing
@@ -87,7 +87,7 @@ Module Module1
                      tablas.ConvertToText(Word.WdTableFieldSeparator.wdSeparateByTabs, False)
                   Next
                End If
-               WordDoc.SaveAs(appPath, FileFormat:=Word.WdSaveFormat.wdFormatUnicodeText)
+               WordDoc.SaveAs(txtPath, FileFormat:=Word.WdSaveFormat.wdFormatUnicodeText)
                Return
             Catch com_excep As System.Runtime.InteropServices.COMException
                Console.WriteLine("ERROR!!! {0}", com_excep.Message)
